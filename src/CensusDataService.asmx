@@ -1,0 +1,1 @@
+<%@ WebService Language="VB" CodeBehind="CensusDataService.vb" Class="LorvaRa.CensusDataService" %>
